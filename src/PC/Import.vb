@@ -294,7 +294,7 @@ Public Class Import
                         If PtoAnterior.z < 0 Then SignoZ = "-"
                         ' The block number after '11' is four digits counting from 0001. From
                         ' 10000 on it has five digits. The 71 word is written with a zero value.
-                        FicheroSalida.WriteLine("*11" & intContadorPtos.ToString("0000") & "+" & Datos(0) & " 71....+0000000000000000 81..00" & SignoX & PtoAnterior.x.ToString("0000000000000000") & " 82..00" & SignoY & PtoAnterior.y.ToString("0000000000000000") & " 83..00" & SignoZ & PtoAnterior.z.ToString("0000000000000000") & " ")
+                        FicheroSalida.WriteLine("*11" & intContadorPtos.ToString("0000") & "+" & Datos(0) & " 71....+0000000000000000 81..00" & SignoX & Math.Abs(PtoAnterior.x).ToString("0000000000000000") & " 82..00" & SignoY & Math.Abs(PtoAnterior.y).ToString("0000000000000000") & " 83..00" & SignoZ & Math.Abs(PtoAnterior.z).ToString("0000000000000000") & " ")
                         intContadorPtos += 1
                     End If
 
@@ -312,6 +312,61 @@ Public Class Import
             Return True
         Catch ex As Exception
             MsgBox("Error en Convertir_X_Y_Z_a_GSI " & ex.Message)
+            Return False
+        End Try
+
+    End Function
+    ''' <summary>
+    ''' Writes each text line with at least four fields (name, x, y, z and an optional code) to an
+    ''' ASCII DXF of the same base name in the export folder: a POINT on the layer named by its
+    ''' code, layer 0 when it has none, and a TEXT with its name at the point. Numbers use "."
+    ''' whatever the regional settings, so that Convertir_DXF_a_GSI reads the file back.
+    ''' </summary>
+    Public Shared Function Convertir_X_Y_Z_C_a_DXF(ByRef Fichero As IO.FileInfo, ByVal Separador As Separadores) As Boolean
+        Try
+            Dim Sepa As Char = SeparadorFichero(Separador)
+            Dim FicheroDXF As String = PDConstantes.DirectorioExport.FullName & "\" & Fichero.Name.Substring(0, Fichero.Name.Length - 4) & ".dxf"
+            Dim FicheroINFO As New IO.FileInfo(FicheroDXF)
+            If FicheroINFO.Exists Then
+                If MsgBox("El archivo de salida " & FicheroDXF & " ya existe. ¿Quieres sobrescribirlo?", MsgBoxStyle.YesNo, "Aviso") <> MsgBoxResult.Yes Then Return False
+                FicheroINFO.Delete()
+                FicheroINFO.Refresh()
+            End If
+            Dim FicheroSalida As New IO.StreamWriter(FicheroINFO.FullName, True)
+            FicheroSalida.AutoFlush = True
+            FicheroSalida.NewLine = vbCrLf
+            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
+            Dim Linea As String
+            Dim Datos As String()
+            Dim Capa, X, Y, Z As String
+
+            Try
+                FicheroSalida.WriteLine(String.Join(vbCrLf, New String() {"  0", "SECTION", "  2", "ENTITIES"}))
+                While Lector.Peek <> -1
+                    Linea = Lector.ReadLine
+                    Datos = Linea.Split(Sepa) 'Name + X + Y + Z + C
+                    If Datos.Length >= 4 Then
+                        Capa = "0"
+                        If (Datos.Length > 4) AndAlso (Datos(4).Trim <> "") Then Capa = Datos(4).Trim
+                        X = DoublePD_Parse(Datos(1)).ToString(Globalization.CultureInfo.InvariantCulture)
+                        Y = DoublePD_Parse(Datos(2)).ToString(Globalization.CultureInfo.InvariantCulture)
+                        Z = DoublePD_Parse(Datos(3)).ToString(Globalization.CultureInfo.InvariantCulture)
+                        FicheroSalida.WriteLine(String.Join(vbCrLf, New String() {"  0", "POINT", "  8", Capa, " 10", X, " 20", Y, " 30", Z, "  0", "TEXT", "  8", Capa, " 10", X, " 20", Y, " 30", Z, " 40", "1.0", "  1", Datos(0).Trim}))
+                    End If
+                End While
+                FicheroSalida.WriteLine(String.Join(vbCrLf, New String() {"  0", "ENDSEC", "  0", "EOF"}))
+            Catch ex As Exception
+                MsgBox("Error en la linea " & Linea & ex.Message)
+                Return False
+            Finally
+                Lector.Close()
+                FicheroSalida.Close()
+            End Try
+
+            MsgBox("Conversion correcta en " & FicheroINFO.FullName)
+            Return True
+        Catch ex As Exception
+            MsgBox("Error en Convertir_X_Y_Z_C_a_DXF " & ex.Message)
             Return False
         End Try
 
@@ -406,7 +461,7 @@ Public Class Import
                     If Punto.Datos.Coordenadas.XYZ.z < 0 Then SignoZ = "-"
                     ' The point name is the counter in 16 digits. Coordinates are metres times
                     ' 1000: x 12.3456 gives 0000000000012346.
-                    FicheroSalida.WriteLine("*11" & intContadorPtos.ToString("0000") & "+" & intContadorPtos.ToString("0000000000000000") & " 81..00" & SignoX & (Punto.Datos.Coordenadas.XYZ.x * 1000).ToString("0000000000000000") & " 82..00" & SignoY & (Punto.Datos.Coordenadas.XYZ.y * 1000).ToString("0000000000000000") & " 83..00" & SignoZ & (Punto.Datos.Coordenadas.XYZ.z * 1000).ToString("0000000000000000"))
+                    FicheroSalida.WriteLine("*11" & intContadorPtos.ToString("0000") & "+" & intContadorPtos.ToString("0000000000000000") & " 81..00" & SignoX & Math.Abs(Punto.Datos.Coordenadas.XYZ.x * 1000).ToString("0000000000000000") & " 82..00" & SignoY & Math.Abs(Punto.Datos.Coordenadas.XYZ.y * 1000).ToString("0000000000000000") & " 83..00" & SignoZ & Math.Abs(Punto.Datos.Coordenadas.XYZ.z * 1000).ToString("0000000000000000"))
                     intContadorPtos += 1
                 Next
 
@@ -1049,8 +1104,8 @@ Seguir:
     ''' </summary>
     Public Shared Function SeparadorFichero(ByRef Separador As Separadores) As Char
         Select Case Separador
-            Case Separadores.Coma : Return ","c
-            Case Separadores.Espacio : Return " "c
+            Case Separadores.comas : Return ","c
+            Case Separadores.espacios : Return " "c
         End Select
     End Function
 
@@ -1143,7 +1198,7 @@ Seguir:
                         ' The header must compact to four tokens, with the date third and the time
                         ' fourth.
                         If Datos.Length <> 4 Then
-                            MsgBox("Error de formato en la linea " & strTmp)
+                            MsgBox("Error de formato en la linea " & Linea)
                             Return False
                         End If
                         PtoBak.Hora = ExtraerHora(Datos(3))
@@ -1160,7 +1215,7 @@ Seguir:
                             If Not (k = -1) Then
                                 AlturaAntena = strTmp.Substring(k + "Alt. Antena".Length, strTmp.Length - (k + "Alt. Antena".Length))
                             ElseIf Not (k2 = -1) Then
-                                AlturaAntena = strTmp.Substring(k2 + "High of Antenna".Length + 1, strTmp.Length - (k2 + "High of Antenna".Length))
+                                AlturaAntena = strTmp.Substring(k2 + "High of Antenna".Length + 1, strTmp.Length - (k2 + "High of Antenna".Length + 1))
                             End If
                         Catch ex As Exception
 

@@ -131,6 +131,42 @@ Public Class InterfaceInicio
 
     End Sub
 
+    ''' <summary>
+    ''' The three IMPORTAR buttons copy a file of their kind, picked in the import folder, into the
+    ''' export folder, where PocketData takes it.
+    ''' </summary>
+    Private Sub BotonImportar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BotonImportDXF.Click, BotonImportMDT.Click, BotonImportPuntos.Click
+        Try
+            PanelImporar.Visible = False
+            PanelConversion.Visible = False
+
+            If sender Is BotonImportDXF Then
+                OpenFileDialog1.Filter = "DXF (*.dxf)|*.dxf"
+            ElseIf sender Is BotonImportMDT Then
+                OpenFileDialog1.Filter = "MDT (*.mdt)|*.mdt"
+            Else
+                OpenFileDialog1.Filter = "TXT (*.txt)|*.txt|DAT (*.dat)|*.dat"
+            End If
+            OpenFileDialog1.InitialDirectory = PDConstantes.DirectorioImport.FullName
+            OpenFileDialog1.Title = "Importar a Pocket Data"
+
+            If OpenFileDialog1.ShowDialog() <> DialogResult.OK Then
+                Exit Sub
+            End If
+
+            If Not ImportPD.Importar_a_PocketData(New IO.FileInfo(OpenFileDialog1.FileName)) Then
+                MsgBox("NO se ha realizado la importacion correctamente", MsgBoxStyle.Critical)
+            End If
+
+        Catch ex As Exception
+            MsgBox("Error en BotonImportar_Click " & ex.Message)
+        Finally
+            PanelImporar.Visible = True
+            PanelConversion.Visible = True
+        End Try
+
+    End Sub
+
     Private Sub OpcionSeparadoComas_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OpcionSeparadoComas.Click
 
         If OpcionSeparadoComas.Checked = True Then
@@ -407,7 +443,8 @@ Public Class InterfaceInicio
                 FichDXF.Delete()
                 FichDXF.Refresh()
             End If
-            Convertir_X_Y_Z_C_a_DXF(FichCC, SeparadorFicheros)
+            ' The list was written with commas, so it is read back with commas.
+            Convertir_X_Y_Z_C_a_DXF(FichCC, Separadores.comas)
 
             MsgBox("Se han creado los siguientes archivos : " & vbCrLf & FichCC.Name & vbCrLf & FichSC.Name & vbCrLf & FichAnexo.Name & vbCrLf & FichDXF.Name)
 

@@ -1,0 +1,5 @@
+Namespace Colecciones.Dibujo
+    ''' <summary>The layers of a drawing.</summary>
+    Public Class Capas
+    End Class
+End Namespace
