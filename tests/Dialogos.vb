@@ -53,10 +53,11 @@ Public Class Dialogos
                     Ventana.DialogResult = DialogResult.Cancel
                 Else
                     Dim Controles As New List(Of Control)({Ventana})
-                    For I As Integer = 0 To Integer.MaxValue
-                        If I = Controles.Count Then Exit For
+                    Dim I As Integer = 0
+                    While I < Controles.Count
                         Controles.AddRange(Controles(I).Controls.Cast(Of Control))
-                    Next
+                        I += 1
+                    End While
                     Controles.OfType(Of ComboBox).First(Function(C) C.GetType Is GetType(ComboBox) AndAlso C.DropDownStyle = ComboBoxStyle.DropDown).Text = Ruta
                     CType(Ventana.AcceptButton, Button).PerformClick()
                 End If
