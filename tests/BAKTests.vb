@@ -12,12 +12,15 @@ Public Class BAKTests
         Return {"Name: P " & " 2004-11-02   " & Hora, "High of Antenna 1.800", "X: a", "X: b", "X: c", "X: " & X & "   Y: " & Y & " H: 50.000 q fixed L1-abc"}
     End Function
 
-    ''' <summary>With spaces chosen, the DXF is still made from the comma-joined _CC.txt.</summary>
+    ''' <summary>
+    ''' With a regional decimal comma (so spaces chosen), the lists are still comma-joined with "."
+    ''' decimals, and the DXF is made from _CC.txt.
+    ''' </summary>
     <Fact>
     Public Sub BAK_ALL_AsociaPromediaYEscribeElDXF()
+        ComaDecimalRegional()
         Dim Ruta = BAK()
         Dim ALL = Importar("gps.all", Registro("16:18:42", "4000.000", "300.000").Concat(Registro("16:20:00", "4000.010", "300.020")).Concat(Registro("16:25:00", "4100.000", "400.000")).ToArray())
-        Pulsar("OpcionSeparadoEspacios")
 
         Dim Mensajes = Convertir(TiposFormatos.BAK_ALL, Ruta, ALL)
 
@@ -25,6 +28,7 @@ Public Class BAKTests
         Assert.Equal({"P1,300.010,4000.005,50.000", "P2,400.000,4100.000,50.000"}, Exportado("gps_SC.txt"))
         Assert.Equal({"P1,300.010,4000.005,50.000,MURO,abc,fixed,1.800", "P2,400.000,4100.000,50.000,SIN,abc,fixed,1.800"}, Exportado("gps_CC_Anexo.txt"))
         Assert.Equal(2, Exportado("gps_CC.dxf").Count(Function(L) L = "POINT"))
+        Assert.Equal({"POINT", "  8", "MURO", " 10", "300.01", " 20", "4000.005", " 30", "50"}, Exportado("gps_CC.dxf").Skip(5).Take(9))
         Assert.StartsWith("Se han creado los siguientes archivos : ", Mensajes.Last())
     End Sub
 

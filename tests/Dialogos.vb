@@ -78,6 +78,7 @@ Public MustInherit Class PruebaVentana
     Implements IDisposable
 
     Protected Ventana As InterfaceInicio
+    Private ReadOnly Cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
     Public Sub New()
         IniciarPDConstantes(Application.StartupPath)
@@ -85,6 +86,15 @@ Public MustInherit Class PruebaVentana
             If Directorio.Exists Then Directorio.Delete(True)
             Directorio.Create()
         Next
+        Ventana = New InterfaceInicio
+        Ventana.Show()
+    End Sub
+
+    ''' <summary>Opens the window again as the program starts with a regional decimal comma (es-ES).</summary>
+    Protected Sub ComaDecimalRegional()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Ventana.Dispose()
+        IniciarPDConstantes(Application.StartupPath)
         Ventana = New InterfaceInicio
         Ventana.Show()
     End Sub
@@ -114,5 +124,6 @@ Public MustInherit Class PruebaVentana
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Ventana.Dispose()
+        Threading.Thread.CurrentThread.CurrentCulture = Cultura
     End Sub
 End Class

@@ -79,23 +79,14 @@ Public Class GSITests
     ''' <summary>With a regional decimal comma the window takes spaces, and refuses commas.</summary>
     <Fact>
     Public Sub ComaDecimalRegional_SoloSeparadoPorEspacios()
-        Dim Cultura = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
-        Try
-            Ventana.Dispose()
-            IniciarPDConstantes(Application.StartupPath)
-            Ventana = New InterfaceInicio
-            Ventana.Show()
-            Dim Ruta = Importar("obra.gsi", P1)
+        ComaDecimalRegional()
+        Dim Ruta = Importar("obra.gsi", P1)
 
-            Dim Mensajes = Pulsar("OpcionSeparadoComas")
-            Convertir(TiposFormatos.GSI_16, Ruta)
+        Dim Mensajes = Pulsar("OpcionSeparadoComas")
+        Convertir(TiposFormatos.GSI_16, Ruta)
 
-            Assert.Equal({"La configuracion regional actual no permite datos separados por comas"}, Mensajes)
-            Assert.Equal({"P1 1,000 2,000 3,000"}, Exportado("obra.txt"))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = Cultura
-        End Try
+        Assert.Equal({"La configuracion regional actual no permite datos separados por comas"}, Mensajes)
+        Assert.Equal({"P1 1,000 2,000 3,000"}, Exportado("obra.txt"))
     End Sub
 
 End Class

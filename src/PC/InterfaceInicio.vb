@@ -419,8 +419,8 @@ Public Class InterfaceInicio
             For Each Punto As Puntos.PuntoWALKER In PtosBase
                 ' Fields here are always joined by commas, whatever separator is selected.
                 ' Coordinates are rounded to three decimals, so 12.3456 is written as 12.346,
-                ' using the current culture's decimal mark.
-                Texto = Punto.Pto.Nombre & "," & Punto.Pto.Coordenadas.XYZ.x.ToString("0.000") & "," & Punto.Pto.Coordenadas.XYZ.y.ToString("0.000") & "," & Punto.Pto.Coordenadas.XYZ.z.ToString("0.000")
+                ' always with "." whatever the regional settings.
+                Texto = Punto.Pto.Nombre & "," & Punto.Pto.Coordenadas.XYZ.x.ToString("0.000", Globalization.CultureInfo.InvariantCulture) & "," & Punto.Pto.Coordenadas.XYZ.y.ToString("0.000", Globalization.CultureInfo.InvariantCulture) & "," & Punto.Pto.Coordenadas.XYZ.z.ToString("0.000", Globalization.CultureInfo.InvariantCulture)
 
                 EscritorCC.WriteLine(Texto & "," & Punto.Pto.Codigo)
                 EscritorSC.WriteLine(Texto)
