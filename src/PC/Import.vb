@@ -52,6 +52,7 @@ Public Class Import
             End If
             Dim UltimoValido As Integer = 0
             Dim Valido As Integer = 0
+            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim FicheroSalida As IO.StreamWriter
             Dim FicheroSalidaInfo As IO.FileInfo
             If GrabarEnArchivo Then
@@ -61,7 +62,6 @@ Public Class Import
                 FicheroSalida = New IO.StreamWriter(FicheroSalidaInfo.FullName, True)
                 FicheroSalida.AutoFlush = True
             End If
-            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim Linea As String
             Dim strCodigo As String = "" 'Ja que això a l'original no es guarda pq estigui en una linia anterior (es el canvi de codi)
             Dim strMem As String = ""
@@ -230,10 +230,10 @@ Public Class Import
                 Lector.Close()
                 If GrabarEnArchivo Then
                     FicheroSalida.Close()
-                    MsgBox("Conversion correcta en " & FicheroSalidaInfo.FullName)
                 End If
             End Try
 
+            If GrabarEnArchivo Then MsgBox("Conversion correcta en " & FicheroSalidaInfo.FullName)
             Return True
         Catch ex As Exception
             MsgBox("Error en Convertir_GSI_a_X_Y_Z " & ex.Message)
@@ -255,10 +255,10 @@ Public Class Import
                 FicheroINFO.Delete()
                 FicheroINFO.Refresh()
             End If
+            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim FicheroSalida As IO.StreamWriter
             FicheroSalida = New IO.StreamWriter(FicheroINFO.FullName, True)
             FicheroSalida.AutoFlush = True
-            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim Linea As String
             Dim intContadorPtos As Integer = 1
             Dim PtoAnterior As PuntoDoubleSimple
@@ -306,9 +306,9 @@ Public Class Import
             Finally
                 Lector.Close()
                 FicheroSalida.Close()
-                MsgBox("Conversion correcta en " & FicheroINFO.FullName)
             End Try
 
+            MsgBox("Conversion correcta en " & FicheroINFO.FullName)
             Return True
         Catch ex As Exception
             MsgBox("Error en Convertir_X_Y_Z_a_GSI " & ex.Message)
@@ -332,10 +332,10 @@ Public Class Import
                 FicheroINFO.Delete()
                 FicheroINFO.Refresh()
             End If
+            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim FicheroSalida As New IO.StreamWriter(FicheroINFO.FullName, True)
             FicheroSalida.AutoFlush = True
             FicheroSalida.NewLine = vbCrLf
-            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim Linea As String
             Dim Datos As String()
             Dim Capa, X, Y, Z As String
@@ -387,11 +387,11 @@ Public Class Import
             End If
 
             Dim intContadorPtos As Integer = 1
+            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim FicheroSalida As IO.StreamWriter
             FicheroSalida = New IO.StreamWriter(FicheroINFO.FullName, True)
             FicheroSalida.AutoFlush = True
 
-            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim Linea As String
             Dim Seleccion As New Elementos
             Dim Capas As New Capas
@@ -554,10 +554,11 @@ Public Class Import
                     Select Case Linea.Tipo
                         Case TipoLineaObsGSI.RE
                             ' After a 41.RE line, lines are read and dropped up to and including
-                            ' the next complete shot line, so that shot is not stored.
+                            ' the next complete shot line, or to the end of the file, so that shot
+                            ' is not stored.
                             Dim lol = Lector.ReadLine()
                             Dim Linea2 As ObsGSI = SacaObsGSI(lol)
-                            While Linea2.Tipo <> TipoLineaObsGSI.RW5
+                            While (lol IsNot Nothing) AndAlso (Linea2.Tipo <> TipoLineaObsGSI.RW5)
                                 lol = Lector.ReadLine()
                                 Linea2 = SacaObsGSI(lol)
                             End While
@@ -618,6 +619,7 @@ Public Class Import
         Try
             Dim strFI As String = ""
             Dim dblAltAparato As Double = -999
+            Dim dblAltPrisma As Double = -999
             Dim strMem As String = ""
             Dim strMemAnterior As String = ""
 
@@ -631,10 +633,10 @@ Public Class Import
                 FicheroINFO.Delete()
                 FicheroINFO.Refresh()
             End If
+            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim FicheroSalida As IO.StreamWriter
             FicheroSalida = New IO.StreamWriter(FicheroINFO.FullName, True)
             FicheroSalida.AutoFlush = True
-            Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim Linea As String
             Dim ObtenerFormato As ObsGSI
 
@@ -646,6 +648,7 @@ Public Class Import
                         Case TipoLineaObsGSI.RW1 'Estación
                             strFI = ObtenerFormato.Nombre
                             dblAltAparato = ObtenerFormato.AltAparato
+                            dblAltPrisma = dblAltAparato
                             ' Valido marks the next shot as the backsight. It also starts True, so
                             ' a shot before any station line is written as BK with an empty OP.
                             Valido = True
@@ -669,26 +672,26 @@ Public Class Import
                             ' The LS line goes before the BK or SS it applies to, and only when m
                             ' differs from the height held.
                             If Valido Then
-                                If dblAltAparato <> ObtenerFormato.Observacion.m Then
+                                If dblAltPrisma <> ObtenerFormato.Observacion.m Then
                                     FicheroSalida.WriteLine("LS,HI" & dblAltAparato.ToString("0.000") & ",HR" & ObtenerFormato.Observacion.m.ToString("0.000"))
                                 End If
                                 ' LH is written with default formatting, LV with four decimals.
                                 FicheroSalida.WriteLine("BK,OP" & strFI & ",BP" & ObtenerFormato.Nombre & ",BS" & ObtenerFormato.Observacion.LH & ",BC" & ObtenerFormato.Observacion.LV.ToString("0.0000") & ",--")
                                 Valido = False
                             Else
-                                If dblAltAparato <> ObtenerFormato.Observacion.m Then
+                                If dblAltPrisma <> ObtenerFormato.Observacion.m Then
                                     FicheroSalida.WriteLine("LS,HI" & dblAltAparato.ToString("0.000") & ",HR" & ObtenerFormato.Observacion.m.ToString("0.000"))
                                 End If
                                 ' Only SS lines carry the code, after the '--' separator.
                                 FicheroSalida.WriteLine("SS,OP" & strFI & ",FP" & ObtenerFormato.Nombre & ",AR" & ObtenerFormato.Observacion.LH & ",ZE" & ObtenerFormato.Observacion.LV.ToString("0.0000") & ",SD" & ObtenerFormato.Observacion.Dg.ToString("0.000") & ",--" & ObtenerFormato.Codigo)
                             End If
-                            ' From here on dblAltAparato holds the last shot's m, so the next LS
-                            ' appears only when m changes.
-                            dblAltAparato = ObtenerFormato.Observacion.m
+                            ' From here on dblAltPrisma holds the last shot's m, so the next LS
+                            ' appears only when m changes; HI stays the station's height.
+                            dblAltPrisma = ObtenerFormato.Observacion.m
                         Case TipoLineaObsGSI.Error_ʼ41ʼ
                             strMem = ObtenerFormato.Codigo
                             If strMem <> "" Then strMemAnterior = strMem
-                            dblAltAparato = ObtenerFormato.Observacion.m
+                            dblAltPrisma = ObtenerFormato.Observacion.m
                         Case Else
                     End Select
                 End While

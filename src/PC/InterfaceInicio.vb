@@ -216,6 +216,7 @@ Public Class InterfaceInicio
     ''' is caught, nothing is returned, so the result is the default False.
     ''' </summary>
     Private Function Trabajo_Completo(ByRef Fichero As IO.FileInfo, ByVal Codigos As Boolean) As Boolean
+        Dim EscritorCC, EscritorSC As IO.StreamWriter
 
         Try
             Dim PtosBase() As Puntos.PuntoGenerico
@@ -265,7 +266,6 @@ Public Class InterfaceInicio
 
             'Escribir fichero xyzc
             Dim FichCC As IO.FileInfo
-            Dim EscritorCC As IO.StreamWriter
             ' The last four characters are cut off the name, which assumes an extension like
             ' ".gsi". Example: obra1.gsi becomes obra1_CC.txt. A name shorter than four characters
             ' throws, and the exception is caught below.
@@ -282,7 +282,6 @@ Public Class InterfaceInicio
 
             'Escribir fichero xyz
             Dim FichSC As IO.FileInfo
-            Dim EscritorSC As IO.StreamWriter
             Dim RutaFichSC As String = PDConstantes.DirectorioExport.FullName & "\" & Fic.Name.Substring(0, Fic.Name.Length - 4) & "_SC.txt"
             FichSC = New IO.FileInfo(RutaFichSC)
             If FichSC.Exists Then
@@ -323,13 +322,15 @@ Public Class InterfaceInicio
                 FichDXF.Delete()
                 FichDXF.Refresh()
             End If
-            Convertir_X_Y_Z_C_a_DXF(FichCC, SeparadorFicheros)
+            If Not Convertir_X_Y_Z_C_a_DXF(FichCC, SeparadorFicheros) Then Return False
 
             MsgBox("Se han creado los siguientes archivos : " & vbCrLf & FichCC.Name & vbCrLf & FichSC.Name & vbCrLf & FichDXF.Name)
 
             Return True
 
         Catch ex As Exception
+            If Not EscritorCC Is Nothing Then EscritorCC.Close()
+            If Not EscritorSC Is Nothing Then EscritorSC.Close()
             MsgBox("Error en Trabajo_Completo " & ex.Message)
         End Try
 
@@ -341,6 +342,7 @@ Public Class InterfaceInicio
     ''' exception.
     ''' </summary>
     Private Function Trabajo_GPS_WALKER(ByRef Fichero As IO.FileInfo) As Boolean
+        Dim EscritorCC, EscritorSC, EscritorAnexo As IO.StreamWriter
 
         Try
 
@@ -391,7 +393,7 @@ Public Class InterfaceInicio
                 FichCC.Delete()
                 FichCC.Refresh()
             End If
-            Dim EscritorCC As New IO.StreamWriter(RutaFichCC, True)
+            EscritorCC = New IO.StreamWriter(RutaFichCC, True)
             EscritorCC.AutoFlush() = True
 
             'Escribir fichero xyz
@@ -401,7 +403,7 @@ Public Class InterfaceInicio
                 FichSC.Delete()
                 FichSC.Refresh()
             End If
-            Dim EscritorSC As New IO.StreamWriter(RutaFichSC, True)
+            EscritorSC = New IO.StreamWriter(RutaFichSC, True)
             EscritorSC.AutoFlush() = True
 
             'Escribir fichero Anexo
@@ -411,7 +413,7 @@ Public Class InterfaceInicio
                 FichAnexo.Delete()
                 FichAnexo.Refresh()
             End If
-            Dim EscritorAnexo As New IO.StreamWriter(RutaFichAnexo, True)
+            EscritorAnexo = New IO.StreamWriter(RutaFichAnexo, True)
             EscritorAnexo.AutoFlush() = True
 
             Dim Texto As String
@@ -444,13 +446,16 @@ Public Class InterfaceInicio
                 FichDXF.Refresh()
             End If
             ' The list was written with commas, so it is read back with commas.
-            Convertir_X_Y_Z_C_a_DXF(FichCC, Separadores.comas)
+            If Not Convertir_X_Y_Z_C_a_DXF(FichCC, Separadores.comas) Then Return False
 
             MsgBox("Se han creado los siguientes archivos : " & vbCrLf & FichCC.Name & vbCrLf & FichSC.Name & vbCrLf & FichAnexo.Name & vbCrLf & FichDXF.Name)
 
             Return True
 
         Catch ex As Exception
+            If Not EscritorCC Is Nothing Then EscritorCC.Close()
+            If Not EscritorSC Is Nothing Then EscritorSC.Close()
+            If Not EscritorAnexo Is Nothing Then EscritorAnexo.Close()
             MsgBox("Error en Trabajo_GPS_WALKER " & ex.Message)
         End Try
 
