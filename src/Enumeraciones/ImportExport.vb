@@ -24,6 +24,6 @@ Namespace Enumeraciones.Import_Export
         RW1 = 1 'Linea de estacion
         RW5 'Linea de punto visado
         RE 'Linea de referencia
-        Error_ʼ41ʼ 'Linea de codigo
+        Codigo 'Linea de codigo
     End Enum
 End Namespace

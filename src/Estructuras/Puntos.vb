@@ -44,7 +44,7 @@ Namespace Estructuras.Elementos
         End Sub
 
         ''' <summary>True once x, y and z have all been read.</summary>
-        Public Function d() As Boolean
+        Public Function EstaCompleto() As Boolean
             Return XYZ.x <> -999 AndAlso XYZ.y <> -999 AndAlso XYZ.z <> -999
         End Function
     End Structure

@@ -147,8 +147,9 @@ Public Class Import
 
                     Next
 
-                    ' NuevoTipo becomes 1 whenever d() is true, replacing the 2 set for a 41 line.
-                    If puntoGSI.Coordenadas.d() Then NuevoTipo = 1
+                    ' NuevoTipo becomes 1 whenever EstaCompleto() is true, replacing the 2 set for a 41
+                    ' line.
+                    If puntoGSI.Coordenadas.EstaCompleto() Then NuevoTipo = 1
 
                     PuntoValido = False
 
@@ -191,7 +192,7 @@ Public Class Import
                         If NuevoTipo = 1 Then PuntoValido = True
                     End If
 
-                    If (PuntoValido) AndAlso (NuevoTipo = 1) AndAlso (puntoGSI.Coordenadas.d()) Then
+                    If (PuntoValido) AndAlso (NuevoTipo = 1) AndAlso (puntoGSI.Coordenadas.EstaCompleto()) Then
                         If PuntosConvertidos Is Nothing Then
                             ReDim PuntosConvertidos(0)
                         Else
@@ -443,8 +444,8 @@ Public Class Import
                     End Select
                 End While
 
-                ' When e() is false the conversion fails before any line is written.
-                If Not Seleccion.e() Then
+                ' When TieneElementos() is false the conversion fails before any line is written.
+                If Not Seleccion.TieneElementos() Then
                     MsgBox("El DXF no tiene puntos")
                     Return False
                 End If
@@ -521,7 +522,7 @@ Public Class Import
 
             End While
             If HayError Then Return False
-            If ZeroPaper And Punto.d() Then Elementos.Puntos.Add(New Dorsario.PocketData.Datos.Elementos.Punto(Punto, 0))
+            If ZeroPaper And Punto.EstaCompleto() Then Elementos.Puntos.Add(New Dorsario.PocketData.Datos.Elementos.Punto(Punto, 0))
 
             Return True
         Catch ex As Exception
@@ -556,11 +557,11 @@ Public Class Import
                             ' After a 41.RE line, lines are read and dropped up to and including
                             ' the next complete shot line, or to the end of the file, so that shot
                             ' is not stored.
-                            Dim lol = Lector.ReadLine()
-                            Dim Linea2 As ObsGSI = SacaObsGSI(lol)
-                            While (lol IsNot Nothing) AndAlso (Linea2.Tipo <> TipoLineaObsGSI.RW5)
-                                lol = Lector.ReadLine()
-                                Linea2 = SacaObsGSI(lol)
+                            Dim LineaSiguiente = Lector.ReadLine()
+                            Dim Linea2 As ObsGSI = SacaObsGSI(LineaSiguiente)
+                            While (LineaSiguiente IsNot Nothing) AndAlso (Linea2.Tipo <> TipoLineaObsGSI.RW5)
+                                LineaSiguiente = Lector.ReadLine()
+                                Linea2 = SacaObsGSI(LineaSiguiente)
                             End While
                         Case TipoLineaObsGSI.RW5
                             Linea.Codigo = strMem
@@ -585,7 +586,7 @@ Public Class Import
                             strMem = ""
                         ' SacaObsGSI returns this type for a 41 word whose third character is not
                         ' '.', which is a plain code line.
-                        Case TipoLineaObsGSI.Error_ʼ41ʼ
+                        Case TipoLineaObsGSI.Codigo
                             strMem = Linea.Codigo
                             If strMem <> "" Then strMemAnterior = strMem
                         Case Else
@@ -688,7 +689,7 @@ Public Class Import
                             ' From here on dblAltPrisma holds the last shot's m, so the next LS
                             ' appears only when m changes; HI stays the station's height.
                             dblAltPrisma = ObtenerFormato.Observacion.m
-                        Case TipoLineaObsGSI.Error_ʼ41ʼ
+                        Case TipoLineaObsGSI.Codigo
                             strMem = ObtenerFormato.Codigo
                             If strMem <> "" Then strMemAnterior = strMem
                             dblAltPrisma = ObtenerFormato.Observacion.m
@@ -804,7 +805,7 @@ Public Class Import
                 End If
 
                 If Not Datos(0).Substring(0, 3) = "41." Then
-                    TempObsGSI.Tipo = TipoLineaObsGSI.Error_ʼ41ʼ
+                    TempObsGSI.Tipo = TipoLineaObsGSI.Codigo
                     Return TempObsGSI
                 End If
                 Tras = TempObsGSI.Codigo
@@ -964,7 +965,7 @@ Seguir:
                 End If
 
                 If Not Datos(0).Substring(0, 3) = "41." Then
-                    TempObsGSI.Tipo = TipoLineaObsGSI.Error_ʼ41ʼ
+                    TempObsGSI.Tipo = TipoLineaObsGSI.Codigo
                     Return TempObsGSI
                 End If
 

@@ -4,7 +4,7 @@ Namespace Seleccion
         Public Puntos As New List(Of Datos.Elementos.Punto)
 
         ''' <summary>True when it holds any element.</summary>
-        Public Function e() As Boolean
+        Public Function TieneElementos() As Boolean
             Return Puntos.Count > 0
         End Function
     End Class
