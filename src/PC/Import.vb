@@ -123,7 +123,7 @@ Public Class Import
                                 If Tipo = "11" Then 'Nombre
                                     ' '0000000000000P12' gives 'P12'. An all-zero name is left as
                                     ' read.
-                                    puntoGSI.Nombre = Dat(1).Substring(0, Dat(1).Length).Trim
+                                    puntoGSI.Nombre = Dat(1).Trim
                                     For I = 0 To puntoGSI.Nombre.Length - 1
                                         If puntoGSI.Nombre.Substring(I, 1) <> "0" Then
                                             puntoGSI.Nombre = puntoGSI.Nombre.Substring(I, puntoGSI.Nombre.Length - I)
@@ -775,7 +775,6 @@ Public Class Import
     ''' string.
     ''' </summary>
     Private Shared Function SacaObsGSI(ByRef Cadena As String) As ObsGSI
-        Dim Tras As String
         Dim TempObsGSI = New ObsGSI
         Try
             TempObsGSI.Tipo = 0
@@ -808,8 +807,7 @@ Public Class Import
                     TempObsGSI.Tipo = TipoLineaObsGSI.Codigo
                     Return TempObsGSI
                 End If
-                Tras = TempObsGSI.Codigo
-                If Tras = "OCUPAR" Then 'Linea de ocupaciones
+                If TempObsGSI.Codigo = "OCUPAR" Then 'Linea de ocupaciones
                     'Buscar altura de aparato
                     Dim strAltApa As String = "44...."
                     Dim strTemp As String = SacaDatoGSIPorNum(Datos, strAltApa)
@@ -833,7 +831,7 @@ Public Class Import
 
                     Return TempObsGSI
 
-                ElseIf Tras = "RE" Then 'Linea de referencia, anotacion del anterior punto visado
+                ElseIf TempObsGSI.Codigo = "RE" Then 'Linea de referencia, anotacion del anterior punto visado
                     'Buscar código de lectura
                     Dim strAltApa As String = "42...." 'Name'
                     TempObsGSI.Nombre = SacaDatoGSIPorNum(Datos, strAltApa)
@@ -927,10 +925,8 @@ Public Class Import
 
         Catch ex As Exception
             MsgBox("Error en SacaObsGSI " & ex.Message)
-            GoTo Seguir
+            Return TempObsGSI
         End Try
-Seguir:
-        Return TempObsGSI
     End Function
 
     ''' <summary>
@@ -938,7 +934,6 @@ Seguir:
     ''' and 86.
     ''' </summary>
     Private Shared Function SacaRW5GSI(ByRef Cadena As String) As ObsGSI
-        Dim Tras As String
         Dim TempObsGSI = New ObsGSI
         Try
             TempObsGSI.Tipo = 0
@@ -969,9 +964,7 @@ Seguir:
                     Return TempObsGSI
                 End If
 
-                Tras = TempObsGSI.Codigo
-
-                If Tras = "OCUPAR" Then 'Linea de ocupaciones
+                If TempObsGSI.Codigo = "OCUPAR" Then 'Linea de ocupaciones
                     'Buscar altura de aparato
                     Dim strAltApa As String = "44...."
                     Dim strTemp As String = SacaDatoGSIPorNum(Datos, strAltApa)
@@ -1007,7 +1000,7 @@ Seguir:
 
                     Return TempObsGSI
 
-                ElseIf Tras = "RE" Then 'Linea de referencia, anotacion del anterior punto visado
+                ElseIf TempObsGSI.Codigo = "RE" Then 'Linea de referencia, anotacion del anterior punto visado
                     'Buscar código de lectura
                     Dim strAltApa As String = "42...." 'Name'
                     TempObsGSI.Nombre = SacaDatoGSIPorNum(Datos, strAltApa)
@@ -1096,10 +1089,8 @@ Seguir:
 
         Catch ex As Exception
             MsgBox("Error en SacaRW5GSI " & ex.Message)
-            GoTo Seguir
+            Return TempObsGSI
         End Try
-Seguir:
-        Return TempObsGSI
     End Function
 
     ''' <summary>
@@ -1124,7 +1115,6 @@ Seguir:
             Dim Lector As New IO.StreamReader(Fichero.FullName, System.Text.Encoding.Default)
             Dim Linea As String
             Dim Datos As String()
-            Dim I As Integer = 1
             Dim Pto As PuntoWALKER
             Dim LstPtoWalker As PuntoWALKER()
 

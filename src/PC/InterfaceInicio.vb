@@ -36,7 +36,7 @@ Public Class InterfaceInicio
             ListBoxFormatos.Items.Add(TiposFormatos.DXF)
             ListBoxFormatos.Items.Add(TiposFormatos.GSI_OBSERV)
             ListBoxFormatos.Items.Add(TiposFormatos.BAK_ALL)
-            ListBoxFormatos.SelectedIndex() = 0
+            ListBoxFormatos.SelectedIndex = 0
         Catch ex As Exception
             MsgBox("Error en New " & ex.Message)
         End Try
@@ -278,7 +278,7 @@ Public Class InterfaceInicio
                 FichCC.Refresh()
             End If
             EscritorCC = New IO.StreamWriter(RutaFichCC, True)
-            EscritorCC.AutoFlush() = True
+            EscritorCC.AutoFlush = True
 
             'Escribir fichero xyz
             Dim FichSC As IO.FileInfo
@@ -289,7 +289,7 @@ Public Class InterfaceInicio
                 FichSC.Refresh()
             End If
             EscritorSC = New IO.StreamWriter(RutaFichSC, True)
-            EscritorSC.AutoFlush() = True
+            EscritorSC.AutoFlush = True
 
             Dim Sep As String = SeparadorFichero(SeparadorFicheros)
 
@@ -394,7 +394,7 @@ Public Class InterfaceInicio
                 FichCC.Refresh()
             End If
             EscritorCC = New IO.StreamWriter(RutaFichCC, True)
-            EscritorCC.AutoFlush() = True
+            EscritorCC.AutoFlush = True
 
             'Escribir fichero xyz
             Dim RutaFichSC As String = PDConstantes.DirectorioExport.FullName & "\" & Fich.Name.Substring(0, Fich.Name.Length - 4) & "_SC.txt"
@@ -404,7 +404,7 @@ Public Class InterfaceInicio
                 FichSC.Refresh()
             End If
             EscritorSC = New IO.StreamWriter(RutaFichSC, True)
-            EscritorSC.AutoFlush() = True
+            EscritorSC.AutoFlush = True
 
             'Escribir fichero Anexo
             Dim RutaFichAnexo As String = PDConstantes.DirectorioExport.FullName & "\" & Fich.Name.Substring(0, Fich.Name.Length - 4) & "_CC_Anexo.txt"
@@ -414,7 +414,7 @@ Public Class InterfaceInicio
                 FichAnexo.Refresh()
             End If
             EscritorAnexo = New IO.StreamWriter(RutaFichAnexo, True)
-            EscritorAnexo.AutoFlush() = True
+            EscritorAnexo.AutoFlush = True
 
             Dim Texto As String
 
