@@ -809,8 +809,8 @@ Public Class Import
                 End If
                 If TempObsGSI.Codigo = "OCUPAR" Then 'Linea de ocupaciones
                     'Buscar altura de aparato
-                    Dim strAltApa As String = "44...."
-                    Dim strTemp As String = SacaDatoGSIPorNum(Datos, strAltApa)
+                    Dim strNumDato As String = "44...."
+                    Dim strTemp As String = SacaDatoGSIPorNum(Datos, strNumDato)
                     If strTemp <> "" Then
                         ' Instrument height is in millimetres: 1600 gives 1.6.
                         TempObsGSI.AltAparato = DoublePD_Parse(strTemp) / 1000
@@ -820,8 +820,8 @@ Public Class Import
                     End If
 
                     'Buscar nombre de base
-                    strAltApa = "42...." 'Name'
-                    TempObsGSI.Nombre = SacaDatoGSIPorNum(Datos, strAltApa)
+                    strNumDato = "42...." 'Name'
+                    TempObsGSI.Nombre = SacaDatoGSIPorNum(Datos, strNumDato)
                     If TempObsGSI.Nombre = "" Then
                         MsgBox("Se esperaba nombre de base correcta en la linea " & Cadena)
                         Return TempObsGSI
@@ -833,8 +833,8 @@ Public Class Import
 
                 ElseIf TempObsGSI.Codigo = "RE" Then 'Linea de referencia, anotacion del anterior punto visado
                     'Buscar código de lectura
-                    Dim strAltApa As String = "42...." 'Name'
-                    TempObsGSI.Nombre = SacaDatoGSIPorNum(Datos, strAltApa)
+                    Dim strNumDato As String = "42...." 'Name'
+                    TempObsGSI.Nombre = SacaDatoGSIPorNum(Datos, strNumDato)
                     If TempObsGSI.Nombre = "" Then
                         MsgBox("Se esperaba nombre de referencia correcta en la linea " & Cadena)
                         Return TempObsGSI
@@ -858,8 +858,8 @@ Public Class Import
 
                 ' All seven of these words must be present for a shot to count. The first missing
                 ' one returns Tipo 0.
-                Dim strAltApa As String = "21.032"
-                Dim strTemp As String = SacaDatoGSIPorNum(Datos, strAltApa)
+                Dim strNumDato As String = "21.032"
+                Dim strTemp As String = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba LH correcto en la linea " & Cadena)
                     Return TempObsGSI
@@ -867,16 +867,16 @@ Public Class Import
                 ' Angles carry five decimals: 12345678 gives 123.45678.
                 TempObsGSI.Observacion.LH = DoublePD_Parse(strTemp) / 100000
 
-                strAltApa = "22.032"
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "22.032"
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba LV correcto en la linea " & Cadena)
                     Return TempObsGSI
                 End If
                 TempObsGSI.Observacion.LV = DoublePD_Parse(strTemp) / 100000
 
-                strAltApa = "31..00"        'Dg
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "31..00"        'Dg
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba Dg correcto en la linea " & Cadena)
                     Return TempObsGSI
@@ -884,32 +884,32 @@ Public Class Import
                 ' Distance, target height and coordinates are in millimetres: 1500 gives 1.5.
                 TempObsGSI.Observacion.Dg = DoublePD_Parse(strTemp) / 1000
 
-                strAltApa = "87..10"        'M
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "87..10"        'M
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba m correcto en la linea " & Cadena)
                     Return TempObsGSI
                 End If
                 TempObsGSI.Observacion.m = DoublePD_Parse(strTemp) / 1000
 
-                strAltApa = "81..00"        'X
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "81..00"        'X
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba x correcto en la linea " & Cadena)
                     Return TempObsGSI
                 End If
                 TempObsGSI.XYZ.XYZ.x = DoublePD_Parse(strTemp) / 1000
 
-                strAltApa = "82..00"        'Y
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "82..00"        'Y
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba y correcto en la linea " & Cadena)
                     Return TempObsGSI
                 End If
                 TempObsGSI.XYZ.XYZ.y = DoublePD_Parse(strTemp) / 1000
 
-                strAltApa = "83..00"        'Z
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "83..00"        'Z
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba z correcto en la linea " & Cadena)
                     Return TempObsGSI
@@ -966,8 +966,8 @@ Public Class Import
 
                 If TempObsGSI.Codigo = "OCUPAR" Then 'Linea de ocupaciones
                     'Buscar altura de aparato
-                    Dim strAltApa As String = "44...."
-                    Dim strTemp As String = SacaDatoGSIPorNum(Datos, strAltApa)
+                    Dim strNumDato As String = "44...."
+                    Dim strTemp As String = SacaDatoGSIPorNum(Datos, strNumDato)
                     If strTemp <> "" Then
                         TempObsGSI.AltAparato = DoublePD_Parse(strTemp) / 1000
                     Else
@@ -976,8 +976,8 @@ Public Class Import
                     End If
 
                     'Buscar nombre de base
-                    strAltApa = "42...." 'Name'
-                    TempObsGSI.Nombre = SacaDatoGSIPorNum(Datos, strAltApa)
+                    strNumDato = "42...." 'Name'
+                    TempObsGSI.Nombre = SacaDatoGSIPorNum(Datos, strNumDato)
                     If TempObsGSI.Nombre = "" Then
                         MsgBox("Se esperaba nombre de base correcta en la linea " & Cadena)
                         Return TempObsGSI
@@ -986,14 +986,14 @@ Public Class Import
 
                     ' Unlike the other words, these three are parsed without first checking for
                     ' ''.
-                    strAltApa = "84..00" 'Est X
-                    strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                    strNumDato = "84..00" 'Est X
+                    strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                     TempObsGSI.XYZ.XYZ.x = DoublePD_Parse(strTemp) / 1000
-                    strAltApa = "85..00" 'Est Y
-                    strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                    strNumDato = "85..00" 'Est Y
+                    strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                     TempObsGSI.XYZ.XYZ.y = DoublePD_Parse(strTemp) / 1000
-                    strAltApa = "86..00" 'Est Z
-                    strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                    strNumDato = "86..00" 'Est Z
+                    strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                     TempObsGSI.XYZ.XYZ.z = DoublePD_Parse(strTemp) / 1000
 
                     TempObsGSI.Tipo = TipoLineaObsGSI.RW1
@@ -1002,8 +1002,8 @@ Public Class Import
 
                 ElseIf TempObsGSI.Codigo = "RE" Then 'Linea de referencia, anotacion del anterior punto visado
                     'Buscar código de lectura
-                    Dim strAltApa As String = "42...." 'Name'
-                    TempObsGSI.Nombre = SacaDatoGSIPorNum(Datos, strAltApa)
+                    Dim strNumDato As String = "42...." 'Name'
+                    TempObsGSI.Nombre = SacaDatoGSIPorNum(Datos, strNumDato)
                     If TempObsGSI.Nombre = "" Then
                         MsgBox("Se esperaba nombre de referencia correcta en la linea " & Cadena)
                         Return TempObsGSI
@@ -1025,56 +1025,56 @@ Public Class Import
                     Return TempObsGSI
                 End If
                 Dim strTemp As String
-                Dim strAltApa As String = "21.032"
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                Dim strNumDato As String = "21.032"
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba LH correcto en la linea " & Cadena)
                     Return TempObsGSI
                 End If
                 TempObsGSI.Observacion.LH = DoublePD_Parse(strTemp) / 100000
 
-                strAltApa = "22.032"
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "22.032"
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba LV correcto en la linea " & Cadena)
                     Return TempObsGSI
                 End If
                 TempObsGSI.Observacion.LV = DoublePD_Parse(strTemp) / 100000
 
-                strAltApa = "31..00"        'Dg
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "31..00"        'Dg
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba Dg correcto en la linea " & Cadena)
                     Return TempObsGSI
                 End If
                 TempObsGSI.Observacion.Dg = DoublePD_Parse(strTemp) / 1000
 
-                strAltApa = "87..10"        'M
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "87..10"        'M
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba m correcto en la linea " & Cadena)
                     Return TempObsGSI
                 End If
                 TempObsGSI.Observacion.m = DoublePD_Parse(strTemp) / 1000
 
-                strAltApa = "81..00"        'X
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "81..00"        'X
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba x correcto en la linea " & Cadena)
                     Return TempObsGSI
                 End If
                 TempObsGSI.XYZ.XYZ.x = DoublePD_Parse(strTemp) / 1000
 
-                strAltApa = "82..00"        'Y
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "82..00"        'Y
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba y correcto en la linea " & Cadena)
                     Return TempObsGSI
                 End If
                 TempObsGSI.XYZ.XYZ.y = DoublePD_Parse(strTemp) / 1000
 
-                strAltApa = "83..00"        'Z
-                strTemp = SacaDatoGSIPorNum(Datos, strAltApa)
+                strNumDato = "83..00"        'Z
+                strTemp = SacaDatoGSIPorNum(Datos, strNumDato)
                 If strTemp = "" Then
                     MsgBox("Se esperaba z correcto en la linea " & Cadena)
                     Return TempObsGSI
