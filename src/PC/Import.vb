@@ -262,7 +262,7 @@ Public Class Import
             FicheroSalida.AutoFlush = True
             Dim Linea As String
             Dim intContadorPtos As Integer = 1
-            Dim PtoAnterior As PuntoDoubleSimple
+            Dim Pto As PuntoDoubleSimple
             Dim Datos As String()
             Dim SignoX As String
             Dim SignoY As String
@@ -285,17 +285,17 @@ Public Class Import
                         End If
                         ' Metres become millimetres, and the zero format rounds: 1234.5678 is
                         ' written as 0000000001234568.
-                        PtoAnterior = New PuntoDoubleSimple(DoublePD_Parse(Datos(1)) * 1000, DoublePD_Parse(Datos(2)) * 1000, DoublePD_Parse(Datos(3)) * 1000)
+                        Pto = New PuntoDoubleSimple(DoublePD_Parse(Datos(1)) * 1000, DoublePD_Parse(Datos(2)) * 1000, DoublePD_Parse(Datos(3)) * 1000)
 
                         SignoX = "+"
                         SignoY = "+"
                         SignoZ = "+"
-                        If PtoAnterior.x < 0 Then SignoX = "-"
-                        If PtoAnterior.y < 0 Then SignoY = "-"
-                        If PtoAnterior.z < 0 Then SignoZ = "-"
+                        If Pto.x < 0 Then SignoX = "-"
+                        If Pto.y < 0 Then SignoY = "-"
+                        If Pto.z < 0 Then SignoZ = "-"
                         ' The block number after '11' is four digits counting from 0001. From
                         ' 10000 on it has five digits. The 71 word is written with a zero value.
-                        FicheroSalida.WriteLine("*11" & intContadorPtos.ToString("0000") & "+" & Datos(0) & " 71....+0000000000000000 81..00" & SignoX & Math.Abs(PtoAnterior.x).ToString("0000000000000000") & " 82..00" & SignoY & Math.Abs(PtoAnterior.y).ToString("0000000000000000") & " 83..00" & SignoZ & Math.Abs(PtoAnterior.z).ToString("0000000000000000") & " ")
+                        FicheroSalida.WriteLine("*11" & intContadorPtos.ToString("0000") & "+" & Datos(0) & " 71....+0000000000000000 81..00" & SignoX & Math.Abs(Pto.x).ToString("0000000000000000") & " 82..00" & SignoY & Math.Abs(Pto.y).ToString("0000000000000000") & " 83..00" & SignoZ & Math.Abs(Pto.z).ToString("0000000000000000") & " ")
                         intContadorPtos += 1
                     End If
 
